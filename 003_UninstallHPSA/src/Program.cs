@@ -174,7 +174,7 @@ namespace UninstallHPSA
                         }                        
                     }
                 }
-                if (Registry.CurrentUser.OpenSubKey("Software\\" + Tasks.set64BitPath() + @"MellaDor\HPSF")!=null)
+                if (Registry.CurrentUser.OpenSubKey(@"Software\MellaDor\HPSF")!=null)
                 {
                     Registry.CurrentUser.DeleteSubKeyTree(@"Software\MellaDor\HPSF");
                 }                
