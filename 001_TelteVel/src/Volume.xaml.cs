@@ -30,9 +30,18 @@ namespace TelteVel
 
         /// <summary>
         /// Click on Yes button
+        /// Unmute the endpoint, set its master volume to half and go on to the speaker test
         /// </summary>
         private void btnYes_Click(object sender, RoutedEventArgs e)
         {
+            AudioEndpointsCtrl.AudioEndpointsCtrl.AudioEndpointInfo aei = new AudioEndpointsCtrl.AudioEndpointsCtrl.AudioEndpointInfo();
+            AudioEndpointsCtrl.AudioEndpointsCtrl endpointctrl = new AudioEndpointsCtrl.AudioEndpointsCtrl();
+            endpointctrl.getAudioEndpointInfoByID(currEndpointID, ref aei);
+
+            endpointctrl.ConfigAudioEndpointMuteStatus(currEndpointID, false);
+            endpointctrl.ConfigAudioEndpointMasterVolumeScalar(currEndpointID, (aei.fVolumeRangeMinDB + aei.fVolumeRangeMaxDB) / 2, 0.5f);
+
+            this.NavigationService.Navigate(new DefaultChoice(currEndpointID));
         }
 
         /// <summary>

@@ -88,8 +88,7 @@ namespace TelteVel
             }
             if (serviceWinMultiMediaClassStatus == false)
             {
-                // The scheduler case returns 3, not MULTIMEDIA_CLASS_SCHEDULER_SERVICE_ERROR (4).
-                return 3;
+                return MULTIMEDIA_CLASS_SCHEDULER_SERVICE_ERROR;
             }
             return 0;
         }

@@ -972,10 +972,10 @@ namespace AudioEndpointsCtrl
                 audioDiagCheck.rightChannelVolumeChanged = true;
             }
 
-           // The return code of playback is ignored, and the restore below runs whether the play
-           // succeeded or not. The native call is told that the volume must already be set before
-           // it plays, which is why the balance change comes first.
-           AudioEndpointsCtrl.playOnSelectedAudioEndpoint(audioEndpointID, audioSrc, iBalance);
+           // The restore below runs whether the play succeeded or not, and the play's result is
+           // returned at the end. The native call is told that the volume must already be set
+           // before it plays, which is why the balance change comes first.
+           int playResult = AudioEndpointsCtrl.playOnSelectedAudioEndpoint(audioEndpointID, audioSrc, iBalance);
 
             // Puts back the per-channel dB level and scalar captured when this object was built,
             // undoing the change made before playback. It indexes the arrays by iChannel, so it
@@ -992,8 +992,8 @@ namespace AudioEndpointsCtrl
             {
                 audioDiagCheck.rightChannelVolumeChanged = false;
             }
-            // Always returns 2, whatever the volume calls or the playback reported.
-            return 2;
+            // The playback's own result: 0 played, 1 file error, anything else a play error.
+            return playResult;
         }
 
     }
