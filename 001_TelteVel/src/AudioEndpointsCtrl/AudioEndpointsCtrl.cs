@@ -548,15 +548,19 @@ namespace AudioEndpointsCtrl
         {
             // This only starts the service; it never stops it first. On a service that is already
             // running, Start raises InvalidOperationException, which is swallowed here, so nothing
-            // changes. WaitForStatus has no timeout and blocks until the service reports Running.
+            // changes. The wait gives up after 30 seconds, so a service that fails to start does
+            // not block the caller, which reads the status again.
             if (sc != null)
             {
                 try
                 {
                     sc.Start();
-                    sc.WaitForStatus(ServiceControllerStatus.Running);
+                    sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30));
                 }
                 catch (System.InvalidOperationException)
+                {
+                }
+                catch (System.ServiceProcess.TimeoutException)
                 {
                 }
             }
@@ -786,10 +790,13 @@ namespace AudioEndpointsCtrl
         {
             uint count = 0;
             string strClassName = "Win32_SoundDevice";
-            ManagementObjectSearcher searcher = new ManagementObjectSearcher("SELECT * FROM " + strClassName);
-            foreach (ManagementObject quero in searcher.Get())
+            using (ManagementObjectSearcher searcher = new ManagementObjectSearcher("SELECT * FROM " + strClassName))
+            using (ManagementObjectCollection devices = searcher.Get())
             {
-                count++;
+                foreach (ManagementObject quero in devices)
+                {
+                    count++;
+                }
             }
             return count;
         }
@@ -802,9 +809,10 @@ namespace AudioEndpointsCtrl
             string strClassName = "Win32_SoundDevice";
             int i = 0;
             ManagementObjectSearcher searcher = new ManagementObjectSearcher("SELECT * FROM " + strClassName);
+            ManagementObjectCollection devices = searcher.Get();
             // Fills entries in the order WMI returns them. It relies on the count query having
             // seen at least as many objects.
-            foreach (ManagementObject queryObj in searcher.Get())
+            foreach (ManagementObject queryObj in devices)
             {
                 soundDeviceList[i] = new SoundDeviceInfoWMI();
                 foreach (PropertyData property
@@ -850,9 +858,8 @@ namespace AudioEndpointsCtrl
                                 soundDeviceList[i].ErrorDescription = (string)property.Value;
                                 break;
                             case "InstallDate":
-                                // The cast needs the boxed value to already be a DateTime. A WMI
-                                // datetime delivered as a string would throw here.
-                                soundDeviceList[i].InstallDate = (DateTime)property.Value;
+                                // WMI delivers a datetime as a DMTF string, which is converted here.
+                                soundDeviceList[i].InstallDate = ManagementDateTimeConverter.ToDateTime((string)property.Value);
                                 break;
                             case "LastErrorCode":
                                 soundDeviceList[i].LastErrorCode = (uint)property.Value;
@@ -900,6 +907,8 @@ namespace AudioEndpointsCtrl
                 }
                 i++;
             }
+            devices.Dispose();
+            searcher.Dispose();
             return;
         }
     }
@@ -934,9 +943,8 @@ namespace AudioEndpointsCtrl
             // AudioEndpointInfo is a struct, so the diagnostics object receives its own copy of
             // the fields. The float arrays inside it are shared references, not copies.
             audioDiagCheck.CurrentEndPointInfo = info;
-            // Only the exact values -100 and 100 choose a channel. Every other balance value falls
-            // back to channel 0, so a centred value such as 0 still turns down channel 0 during
-            // playback.
+            // Only the exact values -100 and 100 choose a channel to turn down. Every other balance
+            // value keeps channel 0 here, but PlayAudio turns no channel down for it.
             if (iBalance == -100)
             {
                 iChannel = 1;//右声道
@@ -954,22 +962,27 @@ namespace AudioEndpointsCtrl
         {
             TelteVel.csAudioCheck audioDiagCheck = (TelteVel.csAudioCheck)System.Windows.Application.Current.Properties["AudioDiags"];
 
-            // Before playback the selected channel is set to the endpoint's minimum dB with a
-            // scalar of 0. The other channel keeps its level, so the test sound is heard on the
-            // other side only. For example, iBalance -100 picks channel 1 here, channel 1 is
-            // turned down, and the sound comes from channel 0.
-            ctrl.ConfigAudioEndpointBalance(audioEndpointID, iChannel, info.fVolumeRangeMinDB, 0);
+            // For a one-sided test (iBalance -100 or 100), the selected channel is set to the
+            // endpoint's minimum dB with a scalar of 0 before playback. The other channel keeps its
+            // level, so the test sound is heard on the other side only. For example, iBalance -100
+            // picks channel 1 here, channel 1 is turned down, and the sound comes from channel 0.
+            // A channel is turned down only when its level was read at construction to put back.
+            bool bTurnDown = (iBalance == -100 || iBalance == 100) && info.fVolumeLevel != null && iChannel < info.fVolumeLevel.Length;
+            if (bTurnDown)
+            {
+                ctrl.ConfigAudioEndpointBalance(audioEndpointID, iChannel, info.fVolumeRangeMinDB, 0);
 
-            // These flags stay true from the turn-down until the restore below. Other code that
-            // reads AudioDiags can tell that a channel is temporarily changed. If playback throws,
-            // the flag is left set.
-            if (iChannel == 0)
-            {
-                audioDiagCheck.leftChannelVolumeChanged = true;
-            }
-            else
-            {
-                audioDiagCheck.rightChannelVolumeChanged = true;
+                // These flags stay true from the turn-down until the restore below. Other code that
+                // reads AudioDiags can tell that a channel is temporarily changed. If playback throws,
+                // the flag is left set.
+                if (iChannel == 0)
+                {
+                    audioDiagCheck.leftChannelVolumeChanged = true;
+                }
+                else
+                {
+                    audioDiagCheck.rightChannelVolumeChanged = true;
+                }
             }
 
            // The restore below runs whether the play succeeded or not, and the play's result is
@@ -978,19 +991,19 @@ namespace AudioEndpointsCtrl
            int playResult = AudioEndpointsCtrl.playOnSelectedAudioEndpoint(audioEndpointID, audioSrc, iBalance);
 
             // Puts back the per-channel dB level and scalar captured when this object was built,
-            // undoing the change made before playback. It indexes the arrays by iChannel, so it
-            // needs fVolumeLevel and fVolumeScalar filled with at least iChannel+1 entries. If the
-            // lookup by ID failed or reported zero channels, the arrays stay null and this line
-            // throws.
-            ctrl.ConfigAudioEndpointBalance(audioEndpointID, iChannel, info.fVolumeLevel[iChannel], info.fVolumeScalar[iChannel]);
+            // undoing the change made before playback.
+            if (bTurnDown)
+            {
+                ctrl.ConfigAudioEndpointBalance(audioEndpointID, iChannel, info.fVolumeLevel[iChannel], info.fVolumeScalar[iChannel]);
 
-            if (iChannel == 0)
-            {
-                audioDiagCheck.leftChannelVolumeChanged = false;
-            }
-            else
-            {
-                audioDiagCheck.rightChannelVolumeChanged = false;
+                if (iChannel == 0)
+                {
+                    audioDiagCheck.leftChannelVolumeChanged = false;
+                }
+                else
+                {
+                    audioDiagCheck.rightChannelVolumeChanged = false;
+                }
             }
             // The playback's own result: 0 played, 1 file error, anything else a play error.
             return playResult;
