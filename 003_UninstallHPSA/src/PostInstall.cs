@@ -105,6 +105,7 @@ namespace UninstallHPSA
                 setupProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden;
                 setupProcess.Start();
                 setupProcess.WaitForExit();               
+                setupProcess.Dispose();
               
             }
             catch { }

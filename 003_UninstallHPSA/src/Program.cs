@@ -69,7 +69,7 @@ namespace UninstallHPSA
                 }
 
                 Console.WriteLine("Uninstalling IXVEVO Support Assistant");
-                remInstallShieldMess(strProductCode);
+                remInstallShieldMess(strProductCode ?? Tasks.getProductGuid());
                 if (!bIsUpgrade)
                 {
                     if (File.Exists(Tasks.getHCPath() + @"tools\HPHASUtil.exe"))
@@ -168,8 +168,10 @@ namespace UninstallHPSA
                 {
                     if (strReg != null)
                     {
-                        if (Registry.LocalMachine.OpenSubKey(strReg) != null)
+                        RegistryKey regkey = Registry.LocalMachine.OpenSubKey(strReg);
+                        if (regkey != null)
                         {
+                            regkey.Close();
                             Registry.LocalMachine.DeleteSubKeyTree(strReg);
                         }                        
                     }
@@ -193,6 +195,7 @@ namespace UninstallHPSA
                     {
                         RegistryKey regkey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\" + Tasks.set64BitPath() + @"Microsoft\Windows\CurrentVersion\Uninstall\InstallShield Uninstall Information", true);
                         regkey.DeleteSubKey(strProductCode);
+                        regkey.Close();
                     }
 
 		    string pathx86 = Environment.GetEnvironmentVariable("programfiles");
@@ -375,6 +378,7 @@ namespace UninstallHPSA
                     regKey.SetValue("never", 0);
                     regKey.SetValue("NDays", 7);
                     regKey.SetValue("Notify", 0);
+                    regKey.Close();
                 }
             }
             catch { }

@@ -47,7 +47,7 @@ namespace UninstallHPSA
                     }
                     
                 }
-                foreach (XmlNode nodeProduct in xmlDocument.DocumentElement.SelectSingleNode("HPHNC").ChildNodes)
+                foreach (XmlNode nodeProduct in xmlDocument.DocumentElement.SelectSingleNode("HPWARR").ChildNodes)
                 {
                     string strProduct = nodeProduct.InnerText;
                     string strShortCut = startupPath + strProduct + ".lnk";
@@ -71,6 +71,7 @@ namespace UninstallHPSA
             {
                 RegistryKey regkey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders");
                 object objStartUpPath = regkey.GetValue("Common Programs");
+                regkey.Close();
                 return (string)objStartUpPath;
             }
             catch
@@ -89,11 +90,13 @@ namespace UninstallHPSA
                 {
                     regkey.DeleteValue("IXVEVO Health Check Scheduler");                    
                 }
+                regkey.Close();
                 RegistryKey regkey86 = Registry.LocalMachine.OpenSubKey(@"Software\Wow6432Node\Microsoft\Windows\CurrentVersion\Run", true);
                 if (regkey86.GetValue("IXVEVO Health Check Scheduler", null) != null)
                 {
                     regkey86.DeleteValue("IXVEVO Health Check Scheduler");
                 }
+                regkey86.Close();
             }
             catch { }
         }

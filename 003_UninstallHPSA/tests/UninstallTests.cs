@@ -23,6 +23,7 @@ namespace UninstallHPSA.Tests
             AddFile(this["localappdata/MellaDor/IXVEVO Support Framework/Reg/reg.txt"]);
             AddFile(this["localappdata/MellaDor/IXVEVO Support Framework/Resources/tray.txt"]);
             AddFile(this["programs/IXVEVO/IXVEVO Support Assistant.lnk"]);
+            AddFile(this["programs/IXVEVO/IXVEVO Warranty.lnk"]);
             SetValue(Registry.LocalMachine, @"SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Common Programs", this["programs"]);
             SetValue(Registry.LocalMachine, MellaDor + @"HPActiveSupport\HPHC", "x", 1);
             SetValue(Registry.LocalMachine, MellaDor + "HPSFUpdater", "x", 1);
@@ -51,6 +52,7 @@ namespace UninstallHPSA.Tests
             Assert.False(Directory.Exists(this["localappdata/MellaDor/IXVEVO Support Framework/Reg"]));
             Assert.False(Directory.Exists(this["localappdata/MellaDor/IXVEVO Support Framework/Resources"]));
             Assert.False(File.Exists(this["programs/IXVEVO/IXVEVO Support Assistant.lnk"]));
+            Assert.False(File.Exists(this["programs/IXVEVO/IXVEVO Warranty.lnk"]));
             Assert.False(KeyExists(Registry.LocalMachine, MellaDor + "HPActiveSupport"));
             Assert.False(KeyExists(Registry.LocalMachine, MellaDor + "HPSFUpdater"));
             Assert.False(KeyExists(Registry.LocalMachine, MellaDor + "CPSS"));
