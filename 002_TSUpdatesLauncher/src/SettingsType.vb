@@ -91,7 +91,8 @@ Public Class SettingsType
     Public Function saveSettings() As Boolean
 
         Try     ' open the CU reg keys to the general and products keys
-            ' The key from the constructor is read-only, so it is reopened for writing.
+            ' The key from the constructor is read-only, so it is closed and reopened for writing.
+            If Not settingsKeyCU Is Nothing Then settingsKeyCU.Close()
             settingsKeyCU = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(regKeyPath, True)
         Catch ex As Exception
             errStr = errStr + "error getting settingsKey to write: " + ex.Message
@@ -110,8 +111,8 @@ Public Class SettingsType
             End If
         Catch ex As Exception
             errStr = errStr + "error saving settings values into registry: " + ex.Message
-            ' If the writable open above failed, the read-only key stays in place, the write
-            ' throws, and the method returns False.
+            ' If the writable open above failed, the closed read-only key stays in place, the
+            ' write throws, and the method returns False.
             Return False
         End Try
         Return True
