@@ -176,8 +176,10 @@ namespace UninstallHPSA
                         }                        
                     }
                 }
-                if (Registry.CurrentUser.OpenSubKey(@"Software\MellaDor\HPSF")!=null)
+                RegistryKey userKey = Registry.CurrentUser.OpenSubKey(@"Software\MellaDor\HPSF");
+                if (userKey!=null)
                 {
+                    userKey.Close();
                     Registry.CurrentUser.DeleteSubKeyTree(@"Software\MellaDor\HPSF");
                 }                
             }
@@ -191,8 +193,10 @@ namespace UninstallHPSA
             {
                 if (strProductCode.Length > 0)
                 {
-                    if (Registry.LocalMachine.OpenSubKey(@"SOFTWARE\" + Tasks.set64BitPath() + @"Microsoft\Windows\CurrentVersion\Uninstall\InstallShield Uninstall Information\" + strProductCode) != null)
+                    RegistryKey productKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\" + Tasks.set64BitPath() + @"Microsoft\Windows\CurrentVersion\Uninstall\InstallShield Uninstall Information\" + strProductCode);
+                    if (productKey != null)
                     {
+                        productKey.Close();
                         RegistryKey regkey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\" + Tasks.set64BitPath() + @"Microsoft\Windows\CurrentVersion\Uninstall\InstallShield Uninstall Information", true);
                         regkey.DeleteSubKey(strProductCode);
                         regkey.Close();
