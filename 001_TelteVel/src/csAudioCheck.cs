@@ -106,7 +106,7 @@ namespace TelteVel
             else if (defaultEndpointVolumeStatus == false)
                 return VOLUME_RESULT_ERROR_VOLUME;
             else
-                return 0;
+                return VOLUME_RESULT_SUCCESS;
         }
         /// <summary>
         /// Check the default audio endpoint's device driver status.

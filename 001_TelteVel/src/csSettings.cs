@@ -370,12 +370,12 @@ namespace TelteVel
                 {
                     // Each failed service, device or driver check sets its own bit. For example, a
                     // failed audio service plus a failed driver gives 0x11, sent as "00000011".
-                    if (myAudioCheck.serviceWinAudioStatus == false) appResultBits |= 0x0000001;
-                    if (myAudioCheck.serviceWinAudioEndpointBuilderStatus == false) appResultBits |= 0x0000002;
-                    if (myAudioCheck.serviceWinMultiMediaClassStatus == false) appResultBits |= 0x0000004;
+                    if (myAudioCheck.serviceWinAudioStatus == false) appResultBits |= csAudioCheck.WIN_AUDIO_SERVICE_ERROR;
+                    if (myAudioCheck.serviceWinAudioEndpointBuilderStatus == false) appResultBits |= csAudioCheck.WIN_AUDIO_ENDPOINT_BUILDER_SERVICE_ERROR;
+                    if (myAudioCheck.serviceWinMultiMediaClassStatus == false) appResultBits |= csAudioCheck.MULTIMEDIA_CLASS_SCHEDULER_SERVICE_ERROR;
 
-                    if (myAudioCheck.audioDeviceStatus == false) appResultBits |= 0x0000008;
-                    if (myAudioCheck.audioDriverStatus == false) appResultBits |= 0x0000010;
+                    if (myAudioCheck.audioDeviceStatus == false) appResultBits |= csAudioCheck.WINDOWS_AUDIO_DEVICE_ERROR;
+                    if (myAudioCheck.audioDriverStatus == false) appResultBits |= csAudioCheck.WINDOWS_AUDIO_DRIVER_ERROR;
                 }
                 
                 diagReturnProperty.Index = 0;
