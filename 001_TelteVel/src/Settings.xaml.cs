@@ -79,13 +79,11 @@ namespace TelteVel
 
         private void hypCollected_Click(object sender, RoutedEventArgs e)
         {
-            HPSFCustomResource.HPSACustomResourceFuncLib HPSAfcs = new HPSFCustomResource.HPSACustomResourceFuncLib();
             HPSAfcs.launchInformationCollected();
         }
 
         private void hypInfo_Click(object sender, RoutedEventArgs e)
         {
-            HPSFCustomResource.HPSACustomResourceFuncLib HPSAfcs = new HPSFCustomResource.HPSACustomResourceFuncLib();
             HPSAfcs.launchMoreInfo();
         }
 
@@ -107,8 +105,8 @@ namespace TelteVel
             rbCEINo.Content = HCSettings.getResourceTranslation("COMMON_No");
             // CIP 1 means sharing is on and 2 means it is off. Any other value leaves both buttons
             // unchecked, so saving then keeps the reporting value unchanged.
-            rbCEIYes.IsChecked = (hpsfReport.getCIP() == 1) ? true : false;
-            rbCEINo.IsChecked = (hpsfReport.getCIP() == 2) ? true : false;
+            rbCEIYes.IsChecked = hpsfReport.getCIP() == 1;
+            rbCEINo.IsChecked = hpsfReport.getCIP() == 2;
 
             // The stored value is a string written by saveSettings; when the key is missing the
             // default "True" shows the welcome screen. A value that is not "True" or "False" makes

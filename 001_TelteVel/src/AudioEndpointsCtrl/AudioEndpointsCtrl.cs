@@ -793,7 +793,7 @@ namespace AudioEndpointsCtrl
             using (ManagementObjectSearcher searcher = new ManagementObjectSearcher("SELECT * FROM " + strClassName))
             using (ManagementObjectCollection devices = searcher.Get())
             {
-                foreach (ManagementObject quero in devices)
+                foreach (ManagementObject queryObj in devices)
                 {
                     count++;
                 }
