@@ -133,10 +133,10 @@ namespace UninstallHPSA
 
                 //remove service
                 string path = System.Environment.GetEnvironmentVariable("windir");
-                string visualstudio_path_vs9 = path + "\\Microsoft.NET" + "\\Framework" + "\\v2.0.50727";
+                string frameworkPath = path + "\\Microsoft.NET" + "\\Framework" + "\\v2.0.50727";
                 Process remServ = new Process();
                 ProcessStartInfo remServicectl = new ProcessStartInfo();
-                remServicectl.FileName = visualstudio_path_vs9 + "\\installutil.exe";
+                remServicectl.FileName = frameworkPath + "\\installutil.exe";
                 if(serviceName=="IXVEVO Support Assistant Service")
                     remServicectl.Arguments = "/u \"" + Tasks.getMainAppPath() + "hpsa_service.exe\"";
                 else

@@ -14,7 +14,7 @@ namespace UninstallHPSA
             try
             {
                 XmlDocument xmlDocument = new XmlDocument();
-                xmlDocument.LoadXml(UninstallHPSA.Properties.Resources.ASLInstallLoc.ToString());
+                xmlDocument.LoadXml(UninstallHPSA.Properties.Resources.ASLInstallLoc);
                 string strCurrentLanguage = Tasks.getAslLanguage();               
                 string startupPath = getStartUpPath() + "\\IXVEVO\\";
                 foreach (XmlNode nodeProduct in xmlDocument.DocumentElement.SelectSingleNode("HPBC").ChildNodes)
