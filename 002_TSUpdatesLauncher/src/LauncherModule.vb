@@ -7,7 +7,7 @@ Module LauncherModule
         ' Must run before any isDebug check. Otherwise debugging stays off for the whole run.
         debugLog.debugFlagRegkeyPath = "Software\Microsoft\Assistance\Client\1.0\Namespaces\OEM"
         If debugLog.isDebug() Then
-            debugLog.debugMessage("============Begin " + Application.ProductName + " v" + Application.ProductVersion.ToString() + "============")
+            debugLog.debugMessage("============Begin " + Application.ProductName + " v" + Application.ProductVersion + "============")
         End If
 
         updateSettingsObj = New UpdateSettings()
